@@ -1,0 +1,52 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Opens frmDownloader as the program does, with its data folder under a new temporary
+''' XDG_CONFIG_HOME, never the real home.
+''' </summary>
+Public Module FormHelper
+
+    Public DataFolder As String
+
+    ''' <summary>A new, empty data folder; config lines, if any, become its Config.INI.</summary>
+    Public Sub NewDataFolder(ParamArray configLines As String())
+        Dim home As String = IO.Path.Combine(IO.Path.GetTempPath(), "whazzup-test-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", home)
+        DataFolder = home & "/WhazzupDownloader"
+        IO.Directory.CreateDirectory(DataFolder)
+        If configLines.Length > 0 Then IO.File.WriteAllLines(DataFolder & "/Config.INI", configLines)
+    End Sub
+
+    Public Function Open(ParamArray configLines As String()) As frmDownloader
+        NewDataFolder(configLines)
+        Return Show()
+    End Function
+
+    ''' <summary>Shows a new form on the current data folder.</summary>
+    Public Function Show() As frmDownloader
+        Dim form As New frmDownloader()
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ''' <summary>Stops the auto download's timer, which would go on ticking after Close, and closes the form.</summary>
+    Public Sub Close(form As frmDownloader)
+        form.chkAuto.Checked = False
+        form.Close()
+    End Sub
+
+    ''' <summary>A loopback port on which nothing listens.</summary>
+    Public Function FreePort() As Integer
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Return port
+    End Function
+
+    Public Function TodaysLog() As String
+        Return IO.File.ReadAllText(DataFolder & "/" & Format(Now, "yyyyMMdd") & ".LOG")
+    End Function
+
+End Module
