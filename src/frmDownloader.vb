@@ -507,14 +507,14 @@ Public Class frmDownloader
 
             Dim SortedList As List(Of String)
 
-            ' Each client line was ended by AppendLine with vbCrLf, so splitting on vbCrLf gives
-            ' one entry per client. Empty entries are dropped, so the count below equals the
+            ' Each client line was ended by AppendLine with Environment.NewLine, so splitting on it
+            ' gives one entry per client. Empty entries are dropped, so the count below equals the
             ' number of clients written. The sort uses the default culture-aware comparer.
-            SortedList = New List(Of String)(sbOnline.ToString.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries))
+            SortedList = New List(Of String)(sbOnline.ToString.Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
             SortedList.Sort()
             ' Join leaves no trailing newline. The AppendLine that writes this block adds the one
             ' that ends it.
-            sbOnline = New StringBuilder(String.Join(vbCrLf, SortedList.ToArray()))
+            sbOnline = New StringBuilder(String.Join(Environment.NewLine, SortedList.ToArray()))
 
             '' BUILD CLIENTS
             sbFile.AppendLine(sbOnline.ToString)

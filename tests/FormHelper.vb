@@ -45,6 +45,35 @@ Public Module FormHelper
         Return port
     End Function
 
+    ''' <summary>
+    ''' Runs job with the URL of the whazzup stand-in (stubs/), started as the README does with
+    ''' stubs/whazzup.json on a free loopback port, and stops the stand-in after it.
+    ''' </summary>
+    Public Sub WithServer(job As Action(Of String))
+        Dim port As Integer = FreePort()
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim start As New ProcessStartInfo("mono", """" & IO.Path.Combine(folder, "WhazzupServer.exe") & """ " & port & " """ & IO.Path.Combine(folder, "whazzup.json") & """")
+        start.UseShellExecute = False
+        start.RedirectStandardOutput = True
+        Dim server As Process = Process.Start(start)
+        Try
+            server.StandardOutput.ReadLine() ' it prints a line once it listens
+            job("http://127.0.0.1:" & port & "/")
+        Finally
+            server.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>Runs the message loop, and so the form's timer, until done gives True or ten seconds pass.</summary>
+    Public Function WaitFor(done As Func(Of Boolean)) As Boolean
+        Dim deadline As Date = Now.AddSeconds(10)
+        While Not done() AndAlso Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return done()
+    End Function
+
     Public Function TodaysLog() As String
         Return IO.File.ReadAllText(DataFolder & "/" & Format(Now, "yyyyMMdd") & ".LOG")
     End Function
