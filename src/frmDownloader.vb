@@ -645,14 +645,15 @@ Public Class frmDownloader
         ' Resetting LastTime makes the countdown restart from a full interval after the dialog
         ' closes.
         LastTime = Now()
-        MyTimer.Start()  ' Enable Timer
+        If chkAuto.Checked Then MyTimer.Start()  ' Enable Timer
     End Sub
 
     Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If Me.WindowState = FormWindowState.Minimized Then
             NotifyIcon.BalloonTipText = "WhazzupDownloader active in the system tray"
             NotifyIcon.ShowBalloonTip(500)
-            Me.ShowInTaskbar = False
+            ' ShowInTaskbar stays: the hidden form has no taskbar button, and under Mono changing it
+            ' recreates the window, which then no longer reads as minimized.
         Else
             Me.ShowInTaskbar = True
         End If
@@ -667,7 +668,7 @@ Public Class frmDownloader
             Application.Exit()
             Logfile("Exit")
         End If
-        MyTimer.Start()  ' Enable Timer
+        If chkAuto.Checked Then MyTimer.Start()  ' Enable Timer
     End Sub
 
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click

@@ -64,9 +64,9 @@ Public Module FormHelper
         End Try
     End Sub
 
-    ''' <summary>Runs the message loop, and so the form's timer, until done gives True or ten seconds pass.</summary>
-    Public Function WaitFor(done As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Now.AddSeconds(10)
+    ''' <summary>Runs the message loop, and so the form's timer, until done gives True or the seconds pass.</summary>
+    Public Function WaitFor(done As Func(Of Boolean), Optional seconds As Integer = 10) As Boolean
+        Dim deadline As Date = Now.AddSeconds(seconds)
         While Not done() AndAlso Now < deadline
             Application.DoEvents()
             Threading.Thread.Sleep(20)

@@ -10,4 +10,17 @@ Public Class StartTests
         form.Close()
     End Sub
 
+    <Fact>
+    Public Sub StartDeletesTheOldestLogsBeyondMaxLogfile()
+        FormHelper.NewDataFolder("[Settings]", "MaxLogfile=3")
+        For Each day As String In {"20260105", "20260101", "20260103", "20260102", "20260104"}
+            IO.File.WriteAllText(FormHelper.DataFolder & "/" & day & ".LOG", "")
+        Next
+        Dim form As frmDownloader = FormHelper.Show()
+        FormHelper.Close(form)
+        Assert.Equal({"20260103.LOG", "20260104.LOG", "20260105.LOG", Format(Now, "yyyyMMdd") & ".LOG"},
+                     IO.Directory.GetFiles(FormHelper.DataFolder, "*.LOG").Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+        Assert.Matches("^\d\d:\d\d:\d\d remove log 20260101.LOG\n\d\d:\d\d:\d\d remove log 20260102.LOG\n\S+ \d\d:\d\d:\d\d Starting", FormHelper.TodaysLog())
+    End Sub
+
 End Class
