@@ -31,7 +31,9 @@ Namespace Org.Mentalis.Files
         Public Sub Write(section As String, key As String, value As String)
             Dim lines As List(Of String) = ReadLines()
             Dim i As Integer = Find(lines, section, key)
-            If i < 0 Then
+            If i >= 0 Then
+                lines(i) = key & "=" & value
+            Else
                 Dim header As Integer = Find(lines, section, Nothing)
                 If header < 0 Then
                     lines.Add("[" & section & "]")
@@ -42,9 +44,8 @@ Namespace Org.Mentalis.Files
                 While i < lines.Count AndAlso Not lines(i).Trim().StartsWith("[")
                     i += 1
                 End While
-                lines.Insert(i, "")
+                lines.Insert(i, key & "=" & value)
             End If
-            lines(i) = key & "=" & value
             IO.File.WriteAllLines(Filename, lines)
         End Sub
 

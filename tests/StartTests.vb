@@ -7,7 +7,7 @@ Public Class StartTests
         Assert.Equal(FormHelper.DataFolder & "/Whazzup.txt", form.txtPath.Text)
         Assert.Equal("https://api.ivao.aero/v2/tracker/whazzup", form.txtURL.Text)
         Assert.Contains("Starting", FormHelper.TodaysLog())
-        form.Close()
+        FormHelper.Close(form)
     End Sub
 
     <Fact>
