@@ -1,5 +1,3 @@
-Imports WhazzupDownloader.Org.Mentalis.Files
-
 Public Class SettingsTests
 
     <Fact>
@@ -35,7 +33,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub IniReaderRules()
         FormHelper.NewDataFolder()
-        Dim ini As New IniReader(FormHelper.DataFolder & "/Test.INI")
+        Dim ini As New Org.Mentalis.Files.IniReader(FormHelper.DataFolder & "/Test.INI")
         Assert.Equal("none", ini.ReadString("Settings", "Path", "none"))
 
         IO.File.WriteAllLines(ini.Filename, {"; kept", "[Other]", "Interval=5", "", "[settings]", "MAXLOGFILE=ten", "Interval = 60"})

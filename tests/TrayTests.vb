@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>Minimizing needs a window manager on the display (the README's test command starts one).</summary>
 Public Class TrayTests
 
@@ -9,7 +7,7 @@ Public Class TrayTests
         form.WindowState = FormWindowState.Minimized
         Assert.True(FormHelper.WaitFor(Function() Not form.Visible AndAlso form.NotifyIcon.Visible))
 
-        GetType(frmDownloader).GetMethod("NotifyIcon_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {form.NotifyIcon, EventArgs.Empty})
+        GetType(frmDownloader).GetMethod("NotifyIcon_DoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, {form.NotifyIcon, EventArgs.Empty})
         Assert.True(FormHelper.WaitFor(Function() form.Visible AndAlso Not form.NotifyIcon.Visible AndAlso form.WindowState = FormWindowState.Normal))
         FormHelper.Close(form)
     End Sub
