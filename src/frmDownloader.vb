@@ -150,7 +150,9 @@ Public Class frmDownloader
             Dim sReader As StreamReader = New StreamReader(response.GetResponseStream())
 
             Dim rawresp As String
-            rawresp = sReader.ReadToEnd()
+            Using response
+                rawresp = sReader.ReadToEnd()
+            End Using
 
             ' The raw response is kept beside the output file as path plus ".json", then read back
             ' from disk for the conversion.
@@ -318,8 +320,6 @@ Public Class frmDownloader
 
             Dim atcs As JArray = CType(jClients("atcs"), JArray)
             For Each item In atcs
-                If item("callsign").ToString = "LEBL_N_TWR" Then Stop
-
                 Dim atcSession As JToken = item("atcSession")
                 Dim atis As Object = Nothing
                 If item("atis") Is Nothing Then
@@ -333,7 +333,7 @@ Public Class frmDownloader
                     If atis.ToString = "" Then atis = JObject.Parse("{'lines': [],'revision':'','timestamp':''}")
                     If atis("lines") Is Nothing Then
                         atis = JObject.Parse("{'lines': [],'revision':'','timestamp':''}")
-                        atisLines = JObject.Parse("{'lines': []}")
+                        atisLines = atis("lines")
                     Else
                         atisLines = atis("lines")
 
@@ -663,7 +663,7 @@ Public Class frmDownloader
     Private Sub mnuExit_Click(sender As Object, e As EventArgs) Handles mnuExit.Click
         ' The timer is stopped while the modal box is open so no download starts underneath it.
         MyTimer.Stop()  ' Disable Timer
-        Dim iRes As Integer = MsgBox("Confirm exit WhazzupDownloader ?", MsgBoxStyle.OkCancel + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Whazzup Downloader")
+        Dim iRes As Integer = MsgBox("Confirm exit WhazzupDownloader ?", MsgBoxStyle.OkCancel + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Whazzup Downloader")
         If iRes = MsgBoxResult.Ok Then
             Application.Exit()
             Logfile("Exit")
@@ -682,6 +682,7 @@ Public Class frmDownloader
             Logfile("Params Saved")
 
         Catch ex As Exception
+            MsgBox("Error:" & ex.Message.ToString, MsgBoxStyle.Critical, "Whazzup Downloader")
 
         End Try
 

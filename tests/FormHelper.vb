@@ -74,6 +74,23 @@ Public Module FormHelper
         Return done()
     End Function
 
+    ''' <summary>
+    ''' Answers each box over form (the Exit box, the folder dialog), which waits in its own message
+    ''' loop, by clicking its button named by reply; Stop the returned timer when done.
+    ''' </summary>
+    Public Function Answer(form As Form, reply As Func(Of String)) As Timer
+        Dim timer As New Timer()
+        timer.Interval = 300
+        AddHandler timer.Tick,
+            Sub()
+                For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToArray()
+                    box.Controls.OfType(Of Button)().First(Function(b) b.Text = reply()).PerformClick()
+                Next
+            End Sub
+        timer.Start()
+        Return timer
+    End Function
+
     Public Function TodaysLog() As String
         Return IO.File.ReadAllText(DataFolder & "/" & Format(Now, "yyyyMMdd") & ".LOG")
     End Function

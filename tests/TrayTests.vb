@@ -16,17 +16,8 @@ Public Class TrayTests
     Public Sub ExitAsksAndOnlyOkEnds()
         Dim form As frmDownloader = FormHelper.Open()
         form.txtURL.Text = "http://127.0.0.1:" & FormHelper.FreePort() & "/"
-        ' Answers the confirm box, which waits in its own message loop, by clicking the button named by reply.
         Dim reply As String = "Cancel"
-        Dim answer As New Timer()
-        answer.Interval = 300
-        AddHandler answer.Tick,
-            Sub()
-                For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToArray()
-                    box.Controls.OfType(Of Button)().First(Function(b) b.Text = reply).PerformClick()
-                Next
-            End Sub
-        answer.Start()
+        Dim answer As Timer = FormHelper.Answer(form, Function() reply)
 
         form.mnuExit.PerformClick()
         Assert.False(FormHelper.WaitFor(Function() form.lblInfo.Text <> "", 2)) ' the paused timer stays off
@@ -43,6 +34,21 @@ Public Class TrayTests
         answer.Stop()
         Assert.True(form.IsDisposed)
         Assert.EndsWith(" Exit" & Environment.NewLine, FormHelper.TodaysLog())
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheFolderDialogRestartsOnlyAnAutoDownload()
+        Dim form As frmDownloader = FormHelper.Open()
+        form.txtURL.Text = "http://127.0.0.1:" & FormHelper.FreePort() & "/"
+        Dim answer As Timer = FormHelper.Answer(form, Function() "Cancel")
+        form.btnFolder.PerformClick()
+        Assert.False(FormHelper.WaitFor(Function() form.lblInfo.Text <> "", 2)) ' the paused timer stays off
+        form.chkAuto.Checked = True
+        form.btnFolder.PerformClick()
+        answer.Stop()
+        form.lblInfo.Text = ""
+        Assert.True(FormHelper.WaitFor(Function() form.lblInfo.Text.StartsWith("Next download in ")))
+        FormHelper.Close(form)
     End Sub
 
 End Class
