@@ -136,10 +136,9 @@ Public Class frmDownloader
 
             Dim sFileDownload As String = txtPath.Text & ".json"
 
-            Const SecurityProtocolTypeTls12 As SecurityProtocolType = CType(3072, SecurityProtocolType)
             ' This sets the protocol for the whole process, replacing any other protocols that
-            ' were enabled. 3072 is the value of SecurityProtocolType.Tls12.
-            System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolTypeTls12
+            ' were enabled.
+            System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
             Dim request As HttpWebRequest
             Dim response As HttpWebResponse = Nothing
