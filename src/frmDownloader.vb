@@ -159,7 +159,7 @@ Public Class frmDownloader
 
             Logfile("Downloaded " & sFileDownload & "(" & rawresp.Length.ToString & " bytes)")
 
-            Dim iOnline As Int16 = 0
+            Dim iServers As Int16 = 0
 
             Dim sUpdateAt As String
             rawresp = System.IO.File.ReadAllText(sFileDownload)
@@ -191,7 +191,7 @@ Public Class frmDownloader
             Dim sbServers As StringBuilder = New StringBuilder
             sbServers.AppendLine("!SERVERS")
             For Each item In jServers
-                iOnline = iOnline + 1
+                iServers = iServers + 1
                 ' Colon is the field separator of the output, so any colon inside a value becomes
                 ' "|" to keep the field count fixed. Every field below follows the same rule.
                 sbServers.Append(item("id").ToString.Replace(":", "|") & ":")
@@ -204,20 +204,16 @@ Public Class frmDownloader
                 sbServers.AppendLine("")
             Next
 
-            Dim iClientOnline As Integer = 0
+            Dim sbAirports As StringBuilder = New StringBuilder
+            sbAirports.AppendLine("!AIRPORTS")
 
-            Dim sbPrefile As StringBuilder = New StringBuilder
-            sbPrefile.AppendLine("!AIRPORTS")
-
-            Dim sbFile As StringBuilder = New StringBuilder
-            sbFile.AppendLine("!CLIENTS")
+            Dim sbClients As StringBuilder = New StringBuilder
+            sbClients.AppendLine("!CLIENTS")
 
             'PILOTS
 
             Dim pilots As JArray = CType(jClients("pilots"), JArray)
             For Each item In pilots
-                iClientOnline = iClientOnline + 1
-
                 Dim pilotSession As JToken = item("pilotSession")
 
                 Dim flightPlan As JToken = item("flightPlan")
@@ -516,7 +512,7 @@ Public Class frmDownloader
             sbOnline = New StringBuilder(String.Join(Environment.NewLine, SortedList.ToArray()))
 
             '' BUILD CLIENTS
-            sbFile.AppendLine(sbOnline.ToString)
+            sbClients.AppendLine(sbOnline.ToString)
 
             ' The fallback is formatted by CStr in the current culture, not as the digit-only form
             ' built above.
@@ -527,15 +523,15 @@ Public Class frmDownloader
             sbGeneral.AppendLine("UPDATE=" & sUpdateAt)
 
             sbGeneral.AppendLine("CONNECTED CLIENTS=" & SortedList.Count.ToString)
-            sbGeneral.AppendLine("CONNECTED SERVERS=" & iOnline.ToString)
+            sbGeneral.AppendLine("CONNECTED SERVERS=" & iServers.ToString)
             sbGeneral.AppendLine("CONNECTED AIRPORTS=0")
 
             ' Section order in the output is GENERAL, CLIENTS, AIRPORTS, SERVERS. AIRPORTS holds
             ' only its header, which matches CONNECTED AIRPORTS=0.
             sbOnline.Length = 0
             sbOnline.Append(sbGeneral.ToString)     ' General
-            sbOnline.Append(sbFile.ToString)        ' Clients
-            sbOnline.Append(sbPrefile.ToString)      ' Airports
+            sbOnline.Append(sbClients.ToString)        ' Clients
+            sbOnline.Append(sbAirports.ToString)      ' Airports
             sbOnline.Append(sbServers.ToString)     ' Servers
 
             ' The status file is written in the system ANSI code page, while the .json copy uses
