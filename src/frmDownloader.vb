@@ -743,28 +743,28 @@ Public Class frmDownloader
         Return fi.Exists
     End Function
 
-    Public Function DbToString(sender As Object)
-        If IsDBNull(sender) Or sender Is Nothing Then
+    Public Function DbToString(value As Object)
+        If IsDBNull(value) Or value Is Nothing Then
             Return ""
         Else
-            Return sender.ToString
+            Return value.ToString
         End If
     End Function
 
-    Public Function DbToNumber(sender As Object)
-        If IsDBNull(sender) Or sender Is Nothing Then
+    Public Function DbToNumber(value As Object)
+        If IsDBNull(value) Or value Is Nothing Then
             Return 0
         Else
-            If sender.ToString = "" Then Return 0
-            Return Convert.ToDouble(sender)
+            If value.ToString = "" Then Return 0
+            Return Convert.ToDouble(value)
         End If
     End Function
 
-    Public Function DbToBoolean(sender As Object)
-        If IsDBNull(sender) Or sender Is Nothing Then
+    Public Function DbToBoolean(value As Object)
+        If IsDBNull(value) Or value Is Nothing Then
             Return False
         Else
-            Return Convert.ToBoolean(sender)
+            Return Convert.ToBoolean(value)
         End If
     End Function
 
