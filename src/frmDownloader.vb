@@ -326,14 +326,8 @@ Public Class frmDownloader
                 Dim atisLines As Object = Nothing
                 If atis IsNot Nothing Then
                     If atis.ToString = "" Then atis = JObject.Parse("{'lines': [],'revision':'','timestamp':''}")
-                    If atis("lines") Is Nothing Then
-                        atis = JObject.Parse("{'lines': [],'revision':'','timestamp':''}")
-                        atisLines = atis("lines")
-                    Else
-                        atisLines = atis("lines")
-
-                    End If
-
+                    If atis("lines") Is Nothing Then atis = JObject.Parse("{'lines': [],'revision':'','timestamp':''}")
+                    atisLines = atis("lines")
                 Else
                     atis = JObject.Parse("{'lines': [],'revision':'','timestamp':''}")
                 End If
